@@ -93,7 +93,7 @@ Public Class ClassFavoriten
     Sub ShowSenderbyFav()
         Sen.Clear()
         Dim fLab As String = GetSelFavLabel()
-        For Each fv In (From f1 As MyFavorit In Favoriten.FavoritenList Where f1.Titel = fLab)
+        For Each fv As MyFavorit In (From f1 As MyFavorit In Favoriten.FavoritenList Where f1.Titel = fLab)
             For Each fid As String In fv.fIDs
                 Dim gli As New GUIListItem
                 ' IDs with no matching stream add no row; Exit For keeps one row per ID.
