@@ -163,12 +163,11 @@ Public Class ClassFilter
     Private Sub SaveTheFilter()
         Dim fi As New MyFilter
         fi.Titel = SetFilterTitel()
-        ' These assignments hand over the same list objects that hold the current ticks; no copy
-        ' is made here.
-        fi.fCountrys = _sCountrys
-        fi.fCitys = _sCitys
-        fi.fGenres = _sGenres
-        fi.fBitrate = _sBitrate
+        ' Copies of the current ticks, so later ticks and ImportFilter leave the saved filter alone.
+        fi.fCountrys = New List(Of String)(_sCountrys)
+        fi.fCitys = New List(Of String)(_sCitys)
+        fi.fGenres = New List(Of String)(_sGenres)
+        fi.fBitrate = New List(Of String)(_sBitrate)
 
         Sharepoint.Filter.FilterList.Add(fi)
         Sharepoint.WriteFilter(Sharepoint.FilterPfad, Sharepoint.Filter)

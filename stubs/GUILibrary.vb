@@ -161,6 +161,7 @@ Namespace MediaPortal.GUI.Library
 
         Public ReadOnly Property Controls As New List(Of GUIControl)
         Public Property FocusedControlId As Integer
+        Private _defaultControlId As Integer
         Public Overridable Property GetID As Integer
 
         Public Overridable Function Init() As Boolean
@@ -186,7 +187,7 @@ Namespace MediaPortal.GUI.Library
                 control.GetID = CInt(element.<id>.Value)
                 Controls.Add(control)
             Next
-            FocusedControlId = CInt(skin.Root.<defaultcontrol>.Value)
+            _defaultControlId = CInt(skin.Root.<defaultcontrol>.Value)
             For Each field In [GetType]().GetFields(BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.NonPublic)
                 Dim bind = field.GetCustomAttribute(Of SkinControlAttribute)()
                 If bind IsNot Nothing Then field.SetValue(Me, GetControl(bind.ID))
@@ -224,6 +225,7 @@ Namespace MediaPortal.GUI.Library
         Public Overridable Function OnMessage(message As GUIMessage) As Boolean
             Select Case message.Message
                 Case GUIMessage.MessageType.GUI_MSG_WINDOW_INIT
+                    FocusedControlId = _defaultControlId
                     OnPageLoad()
                 Case GUIMessage.MessageType.GUI_MSG_WINDOW_DEINIT
                     OnPageDestroy(message.Param1)
