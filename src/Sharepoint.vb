@@ -10,28 +10,32 @@ Public Module Sharepoint
 
     Public ReadOnly Property SenderPfad As String
         Get
-            Return Path.Combine(Config.GetFolder(Config.Dir.Config), "MyWebradioSender.xml")
+            Return InConfig("MyWebradioSender.xml")
         End Get
     End Property
 
     Public ReadOnly Property FavoritenPfad As String
         Get
-            Return Path.Combine(Config.GetFolder(Config.Dir.Config), "MyWebradioFavoriten.xml")
+            Return InConfig("MyWebradioFavoriten.xml")
         End Get
     End Property
 
     Public ReadOnly Property FilterPfad As String
         Get
-            Return Path.Combine(Config.GetFolder(Config.Dir.Config), "MyWebradioFilter.xml")
+            Return InConfig("MyWebradioFilter.xml")
         End Get
     End Property
 
     ''' <summary>Ends with a separator, since GetLogo appends the title to it.</summary>
     Public ReadOnly Property LogoPfad As String
         Get
-            Return Path.Combine(Config.GetFolder(Config.Dir.Config), "MyWebradioLogos") & Path.DirectorySeparatorChar
+            Return InConfig("MyWebradioLogos") & Path.DirectorySeparatorChar
         End Get
     End Property
+
+    Private Function InConfig(ByVal name As String) As String
+        Return Path.Combine(Config.GetFolder(Config.Dir.Config), name)
+    End Function
 
     Public Radios As New MyStreams
     Public Favoriten As New MyFavoriten

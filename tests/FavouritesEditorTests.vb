@@ -52,7 +52,7 @@ Public Class FavouritesEditorTests : Inherits HostTest
     <Fact> Public Sub V7_SaveGivesLoveToListedStationsOnly()
         Run("click 8")
         Assert.Equal({True, False, True, False, True}, {1, 2, 3, 4, 5}.Select(Function(id) Station(id).Love))
-        Assert.Equal(2, Stored(Of MyFavoriten)("MyWebradioFavoriten.xml").FavoritenList.Count)
+        Assert.Equal(2, StoredFavoriten().Count)
     End Sub
 
 End Class

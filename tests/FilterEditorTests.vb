@@ -1,19 +1,18 @@
 ''' <summary>The filter editor, 5672, opened from the station window.</summary>
 Public Class FilterEditorTests : Inherits HostTest
 
-    Private Const FilterFile = "MyWebradioFilter.xml"
-
     Public Sub New()
         Run("open 5670")
     End Sub
 
     Private Function StoredFilters() As List(Of MyFilter)
-        Return Stored(Of MyFilters)(FilterFile).FilterList
+        Sharepoint.ReadFilter(Sharepoint.FilterPfad)
+        Return Sharepoint.Filter.FilterList
     End Function
 
     <Fact> Public Sub F1_OpenWritesTheFileAndListsDistinctSortedParts()
         Run("open 5672")
-        Assert.True(File.Exists(Path.Combine(Folder, FilterFile)))
+        Assert.True(File.Exists(Sharepoint.FilterPfad))
         Assert.Equal({"Austria", "Germany", "Switzerland"}, Rows(201))
         Assert.Equal({"Berlin", "Dresden", "Hamburg", "Innsbruck", "Muenchen", "Wien", "Zuerich"}, Rows(202))
         Assert.Equal({"Ambient", "Blues", "Classical", "Dance", "Folk", "Jazz", "Metal", "Pop", "Rock"}, Rows(203))
@@ -65,7 +64,7 @@ Public Class FilterEditorTests : Inherits HostTest
     End Sub
 
     <Fact> Public Sub F5_DeletesTheChosenFilter()
-        Store(FilterFile, New MyFilters With {.FilterList = {New MyFilter With {.Titel = "X"}, New MyFilter With {.Titel = "Y"}}.ToList()})
+        Sharepoint.WriteFilter(Sharepoint.FilterPfad, New MyFilters With {.FilterList = {New MyFilter With {.Titel = "X"}, New MyFilter With {.Titel = "Y"}}.ToList()})
         Run("open 5672")
         Run("click 7", "X")
         Assert.Equal({"Y"}, StoredFilters().Select(Function(f) f.Titel))

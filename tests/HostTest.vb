@@ -1,5 +1,3 @@
-Imports System.Xml.Serialization
-
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ''' <summary>
@@ -40,29 +38,23 @@ Public MustInherit Class HostTest : Implements IDisposable
         Return GUIPropertyManager.GetProperty(name)
     End Function
 
-    ''' <summary>Reads a data file of the config folder as it is stored.</summary>
-    Protected Function Stored(Of T)(fileName As String) As T
-        Using reader As New StreamReader(Path.Combine(Folder, fileName))
-            Return DirectCast(New XmlSerializer(GetType(T)).Deserialize(reader), T)
-        End Using
+    ''' <summary>The station as the station file holds it.</summary>
+    Protected Shared Function Station(id As Integer) As MyStream
+        Sharepoint.ReadRadioStream(Sharepoint.SenderPfad)
+        Return Sharepoint.Radios.StreamList.Single(Function(s) s.ID = id)
     End Function
 
-    Protected Sub Store(Of T)(fileName As String, data As T)
-        Using writer As New StreamWriter(Path.Combine(Folder, fileName))
-            Call New XmlSerializer(GetType(T)).Serialize(writer, data)
-        End Using
-    End Sub
-
-    Protected Function Station(id As Integer) As MyStream
-        Return Stored(Of MyStreams)("MyWebradioSender.xml").StreamList.Single(Function(s) s.ID = id)
+    Protected Shared Function StoredFavoriten() As List(Of MyFavorit)
+        Sharepoint.ReadFavoriten(Sharepoint.FavoritenPfad)
+        Return Sharepoint.Favoriten.FavoritenList
     End Function
 
     Protected Shared Function Favorit(titel As String, ParamArray ids As String()) As MyFavorit
         Return New MyFavorit With {.Titel = titel, .fIDs = ids.ToList()}
     End Function
 
-    Protected Sub StoreFavoriten(ParamArray lists As MyFavorit())
-        Store("MyWebradioFavoriten.xml", New MyFavoriten With {.FavoritenList = lists.ToList()})
+    Protected Shared Sub StoreFavoriten(ParamArray lists As MyFavorit())
+        Sharepoint.WriteFavoriten(Sharepoint.FavoritenPfad, New MyFavoriten With {.FavoritenList = lists.ToList()})
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose

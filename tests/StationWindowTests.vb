@@ -62,7 +62,7 @@ Public Class StationWindowTests : Inherits HostTest
 
     <Fact> Public Sub T6_FilterKeepsStationsMatchingEveryPart()
         Dim filter As New MyFilter With {.Titel = "Deutsch", .fCountrys = {"Germany"}.ToList(), .fGenres = {"Pop", "Rock"}.ToList()}
-        Store("MyWebradioFilter.xml", New MyFilters With {.FilterList = {filter}.ToList()})
+        Sharepoint.WriteFilter(Sharepoint.FilterPfad, New MyFilters With {.FilterList = {filter}.ToList()})
         Run("open 5670")
         Run("click 6", "Deutsch")
         Assert.Equal({"Hafen Rock", "Spree Pop"}, Rows(50))
@@ -89,7 +89,7 @@ Public Class StationWindowTests : Inherits HostTest
         Run("down")
         Run("click 12", "Abend")
         Run("click 12", "Abend")
-        Assert.Equal({"3"}, Stored(Of MyFavoriten)("MyWebradioFavoriten.xml").FavoritenList(0).fIDs)
+        Assert.Equal({"3"}, StoredFavoriten()(0).fIDs)
         Assert.True(Station(3).Love)
         Assert.Equal("love.png", Prop("#stream.love"))
     End Sub
@@ -98,7 +98,7 @@ Public Class StationWindowTests : Inherits HostTest
         StoreFavoriten(Favorit("Morgen", "1"), Favorit("Abend", "2"))
         Run("open 5670")
         Run("click 13", "1")
-        Dim lists = Stored(Of MyFavoriten)("MyWebradioFavoriten.xml").FavoritenList
+        Dim lists = StoredFavoriten()
         Assert.Equal({"1"}, lists(0).fIDs)
         Assert.Empty(lists(1).fIDs)
         Assert.False(Station(2).Love)
