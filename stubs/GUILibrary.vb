@@ -85,14 +85,18 @@ Namespace MediaPortal.GUI.Library
         Public Property GetID As Integer
 
         Public Shared Sub AddListItemControl(windowId As Integer, controlId As Integer, item As GUIListItem)
-            DirectCast(GUIWindowManager.GetWindow(windowId).GetControl(controlId), GUIListControl).Add(item)
+            FindList(windowId, controlId).Add(item)
         End Sub
 
         ''' <summary>Moves the list's cursor; an index out of range leaves it where it is.</summary>
         Public Shared Sub SelectItemControl(windowId As Integer, controlId As Integer, index As Integer)
-            Dim list = DirectCast(GUIWindowManager.GetWindow(windowId).GetControl(controlId), GUIListControl)
+            Dim list = FindList(windowId, controlId)
             If index >= 0 AndAlso index < list.Count Then list.SelectedListItemIndex = index
         End Sub
+
+        Private Shared Function FindList(windowId As Integer, controlId As Integer) As GUIListControl
+            Return DirectCast(GUIWindowManager.GetWindow(windowId).GetControl(controlId), GUIListControl)
+        End Function
     End Class
 
     Public Class GUIButtonControl : Inherits GUIControl
@@ -129,7 +133,7 @@ Namespace MediaPortal.GUI.Library
 
         Public Sub RemoveItem(index As Integer)
             ListItems.RemoveAt(index)
-            If SelectedListItemIndex >= Count Then SelectedListItemIndex = Math.Max(0, Count - 1)
+            If SelectedListItemIndex >= Count Then ScrollToEnd()
         End Sub
 
         Public Sub ScrollToEnd()
