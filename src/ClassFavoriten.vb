@@ -133,6 +133,7 @@ Public Class ClassFavoriten
         vb.IsSearchKeyboard = True
         vb.Reset()
         vb.DoModal(GetID)
+        If Not vb.IsConfirmed Then Return
         Dim fn As New MyFavorit
         fn.Titel = vb.Text
         Favoriten.FavoritenList.Add(fn)
@@ -164,6 +165,7 @@ Public Class ClassFavoriten
             vb.Reset()
             vb.Text = GetSelFavLabel()
             vb.DoModal(Me.GetID)
+            If Not vb.IsConfirmed Then Return
             ' Titles may repeat; only the first match is renamed, but every row with the new title
             ' is reselected.
             For Each f1 As MyFavorit In (From f2 As MyFavorit In Favoriten.FavoritenList Where f2.Titel = GetSelFavLabel())

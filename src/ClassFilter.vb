@@ -163,6 +163,8 @@ Public Class ClassFilter
     Private Sub SaveTheFilter()
         Dim fi As New MyFilter
         fi.Titel = SetFilterTitel()
+        ' A cancelled keyboard saves nothing.
+        If fi.Titel Is Nothing Then Return
         ' Copies of the current ticks, so later ticks and ImportFilter leave the saved filter alone.
         fi.fCountrys = New List(Of String)(_sCountrys)
         fi.fCitys = New List(Of String)(_sCitys)
@@ -216,6 +218,7 @@ Public Class ClassFilter
         keyboard.IsSearchKeyboard = True
         keyboard.Reset()
         keyboard.DoModal(GetID)
+        If Not keyboard.IsConfirmed Then Return Nothing
         Return keyboard.Text
     End Function
 
@@ -437,16 +440,16 @@ Public Class ClassFilter
         Dim li As New List(Of String)
         Dim s0 As String
         For Each s As MyStream In Sharepoint.Radios.StreamList
-            ' Pads to three digits so the text sort orders bitrates by number: "96 kbps" becomes
-            ' "096" and sorts before "128". Only the last three characters are kept.
-            s0 = Strings.Right("000" & s.Bitrate.Replace(" kbps", ""), 3)
+            ' Pads to five digits so the text sort orders bitrates by number: "96 kbps" becomes
+            ' "00096" and sorts before "00128". Longer values are kept whole.
+            s0 = s.Bitrate.Replace(" kbps", "").PadLeft(5, "0"c)
             If Not li.Contains(s0) Then
                 li.Add(s0)
             End If
         Next
         li.Sort()
         For Each s0 In li
-            ' CInt drops the padding again, so "096" is shown as "96 kbps".
+            ' CInt drops the padding again, so "00096" is shown as "96 kbps".
             _sortedBitrate.Add(CInt(s0) & " kbps")
         Next
     End Sub

@@ -114,7 +114,7 @@ Public Class ClassTitel : Inherits GUIWindow : Implements ISetupForm
         Sharepoint.ReadFavoriten(CStr(Sharepoint.FavoritenPfad))
         Sharepoint.ReadFilter(CStr(Sharepoint.FilterPfad))
         ' Search_Now replaces _radios with its matches, so after a search this stays set and
-        ' Load_Faced lists the search result.
+        ' Load_Faced lists the search result; the reset button lists all stations again.
         If _radios Is Nothing Then
             Sharepoint.ReadRadioStream(Sharepoint.SenderPfad)
             _radios = Sharepoint.Radios
@@ -152,8 +152,11 @@ Public Class ClassTitel : Inherits GUIWindow : Implements ISetupForm
         GUIPropertyManager.SetProperty("#itemcount", Utils.GetObjectCountLabel(CntrlFacade.Count))
         GUIPropertyManager.SetProperty("#currentmodule", "Sender")
         GUIPropertyManager.SetProperty("#stream.sort", "Sender")
-        GUIControl.SelectItemControl(GetID, CntrlFacade.GetID, CntrlFacade.SelectedListItem.ItemId)
-        SetInfo(CntrlFacade.SelectedListItem.DVDLabel)
+        ' Selection and info are set only when there are entries to select.
+        If CntrlFacade.Count > 0 Then
+            GUIControl.SelectItemControl(GetID, CntrlFacade.GetID, CntrlFacade.SelectedListItem.ItemId)
+            SetInfo(CntrlFacade.SelectedListItem.DVDLabel)
+        End If
     End Sub
 
     ''' <summary>
@@ -258,6 +261,7 @@ Public Class ClassTitel : Inherits GUIWindow : Implements ISetupForm
                 Remove_Station()
             End If
             If control Is ResetStations Then
+                _radios = Sharepoint.Radios
                 Load_Faced()
             End If
 
@@ -275,8 +279,8 @@ Public Class ClassTitel : Inherits GUIWindow : Implements ISetupForm
 #Region "Button 6 Filter"
 
     ''' <summary>
-    ''' Rebuilds the list from the full station list, keeping stations that match every part of
-    ''' the chosen filter.
+    ''' Rebuilds the list from the full station list, keeping stations that are not hidden and
+    ''' match every part of the chosen filter.
     ''' </summary>
     Sub FilterStreams()
         'Dialog für Auswahl einblenden
@@ -308,6 +312,7 @@ Public Class ClassTitel : Inherits GUIWindow : Implements ISetupForm
                                                 And Sharepoint._contains(actFilter.fCitys, s.City) _
                                                 And Sharepoint._contains2(actFilter.fGenres, s.Genres) _
                                                 And Sharepoint._contains(actFilter.fBitrate, s.Bitrate) _
+                                                And Not s.Block _
                                                 Select s Distinct
         CntrlFacade.Clear()
         For Each m In query
@@ -355,8 +360,9 @@ Public Class ClassTitel : Inherits GUIWindow : Implements ISetupForm
 
 #Region "Button 14 Search"
     ''' <summary>
-    ''' Case-insensitive substring match on the title. An empty input matches every station,
-    ''' because InStr returns the start position for an empty search string.
+    ''' Case-insensitive substring match on the titles of stations that are not hidden. An empty
+    ''' input matches each of them, because InStr returns the start position for an empty search
+    ''' string.
     ''' </summary>
     Private Sub Search_Now()
         Dim keyboard As VirtualKeyboard = DirectCast(GUIWindowManager.GetWindow(1002), VirtualKeyboard)
@@ -369,12 +375,11 @@ Public Class ClassTitel : Inherits GUIWindow : Implements ISetupForm
         Dim text As String = keyboard.Text
 
         CntrlFacade.Clear()
-        ' The matches also become _radios, so ResetStations and OnPageLoad show this subset
-        ' afterwards.
+        ' The matches also become _radios, so OnPageLoad shows this subset afterwards.
         _radios = New MyStreams()
 
         For Each t In Sharepoint.Radios.StreamList
-            If InStr(1, t.Titel, text, CompareMethod.Text) <> 0 Then
+            If InStr(1, t.Titel, text, CompareMethod.Text) <> 0 And Not t.Block Then
                 Dim item1 As New GUIListItem
                 item1.Path = t.URL
                 item1.ItemId = t.ID
@@ -530,9 +535,8 @@ Public Class ClassTitel : Inherits GUIWindow : Implements ISetupForm
                     'Fav in Userdaten
                     For Each stream In Sharepoint.Radios.StreamList
                         If id = stream.ID Then
-                            ' Love is cleared for the station once it is removed from the
-                            ' chosen list.
-                            stream.Love = False
+                            ' Love stays only while another list still holds the station.
+                            stream.Love = Sharepoint.Favoriten.FavoritenList.Any(Function(f) f.fIDs.Contains(CStr(id)))
                             Sharepoint.WriteRadioStreams(Sharepoint.SenderPfad, Sharepoint.Radios)
                             Exit For
                         End If

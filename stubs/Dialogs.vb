@@ -66,15 +66,18 @@ Namespace MediaPortal.Dialogs
 
         Public Property IsSearchKeyboard As Boolean
         Public Property Text As String = ""
+        Public ReadOnly Property IsConfirmed As Boolean
 
         Public Sub Reset()
             Text = ""
         End Sub
 
-        ''' <summary>The line read becomes Text.</summary>
+        ''' <summary>The line read becomes Text; an empty line or the end of input cancels.</summary>
         Public Sub DoModal(parentId As Integer)
             Console.WriteLine("[keyboard] {0}", Text)
-            Text = If(Console.ReadLine(), "")
+            Dim line = Console.ReadLine()
+            _IsConfirmed = Not String.IsNullOrEmpty(line)
+            If IsConfirmed Then Text = line
         End Sub
     End Class
 

@@ -29,7 +29,9 @@ Public Class FavouritesEditorTests : Inherits HostTest
         Assert.Equal({"3"}, Sharepoint.Favoriten.FavoritenList(1).fIDs)
     End Sub
 
-    <Fact> Public Sub V4_AppendsANewList()
+    <Fact> Public Sub V4_AppendsANewList_ButNotWhenTheKeyboardIsCancelled()
+        Run("click 5", "")
+        Assert.Equal({"Morgen", "Abend"}, Rows(20))
         Run("click 5", "Nacht")
         Assert.Equal({"Morgen", "Abend", "Nacht"}, Rows(20))
         Assert.Equal({"Nacht"}, Ticked(20))

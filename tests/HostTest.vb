@@ -16,11 +16,17 @@ Public MustInherit Class HostTest : Implements IDisposable
         Setup = Host.Start(GetType(ClassTitel).Assembly, Path.Combine(output, "skin"), Folder)
     End Sub
 
-    ''' <summary>Runs one typed command; the answers are the lines its dialogs read.</summary>
-    Protected Sub Run(command As String, ParamArray answers As String())
+    ''' <summary>
+    ''' Runs one typed command; the answers are the lines its dialogs read. Returns what the host
+    ''' printed.
+    ''' </summary>
+    Protected Function Run(command As String, ParamArray answers As String()) As String
         Console.SetIn(New StringReader(String.Join(vbLf, answers)))
+        Dim printed As New StringWriter
+        Console.SetOut(printed)
         Host.Execute(command)
-    End Sub
+        Return printed.ToString()
+    End Function
 
     Protected Function List(controlId As Integer) As GUIListControl
         Return DirectCast(GUIWindowManager.GetWindow(GUIWindowManager.ActiveWindow).GetControl(controlId), GUIListControl)

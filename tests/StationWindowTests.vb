@@ -13,12 +13,16 @@ Public Class StationWindowTests : Inherits HostTest
         Assert.Equal(5670, GUIWindowManager.ActiveWindow)
     End Sub
 
-    <Fact> Public Sub T2_ListsStationsThatAreNotBlocked()
+    <Fact> Public Sub T2_ListsStationsThatAreNotBlocked_AndReopensAfterASearchThatFoundNone()
         Run("open 5670")
         Assert.Equal(All, Rows(50))
         Assert.Contains("6", Prop("#itemcount"))
         Assert.Equal("Sender", Prop("#currentmodule"))
         Assert.Equal("Sender", Prop("#stream.sort"))
+        Run("click 14", "zzz")
+        Run("open 5673")
+        Assert.DoesNotContain("plug-in error", Run("back"))
+        Assert.Empty(Rows(50))
     End Sub
 
     <Fact> Public Sub T3_LogoFileThenLogoValueThenDefault()
@@ -121,10 +125,10 @@ Public Class StationWindowTests : Inherits HostTest
         Assert.True(Station(2).Block)
     End Sub
 
-    <Fact> Public Sub T12_ResetRebuildsTheListWithoutBlockedStations()
+    <Fact> Public Sub T12_ResetListsAllStationsAfterASearch_WithoutBlockedOnes()
         Run("open 5670")
-        Run("click 6", "")
-        Assert.Contains("Elbe Nacht", Rows(50))
+        Run("click 14", "jazz")
+        Assert.Equal({"Donau Jazz"}, Rows(50))
         Run("click 19")
         Assert.Equal(All, Rows(50))
     End Sub
