@@ -126,7 +126,7 @@ Public Class ClassFavoriten
 #End Region
 #Region "Create / Delete / Rename / Save / Load / SelLabel"
     Private Sub L_Create()
-        Dim vb As VirtualKeyboard = DirectCast(GUIWindowManager.GetWindow(1002), VirtualKeyboard)
+        Dim vb As VirtualKeyboard = DirectCast(GUIWindowManager.GetWindow(GUIWindow.Window.WINDOW_VIRTUAL_KEYBOARD), VirtualKeyboard)
         If vb Is Nothing Then
             Return
         End If
@@ -157,7 +157,7 @@ Public Class ClassFavoriten
     End Sub
     Private Sub L_Rename()
         If GetSelFavLabel() <> "" Then
-            Dim vb As VirtualKeyboard = DirectCast(GUIWindowManager.GetWindow(1002), VirtualKeyboard)
+            Dim vb As VirtualKeyboard = DirectCast(GUIWindowManager.GetWindow(GUIWindow.Window.WINDOW_VIRTUAL_KEYBOARD), VirtualKeyboard)
             If vb Is Nothing Then
                 Return
             End If

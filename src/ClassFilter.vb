@@ -193,7 +193,7 @@ Public Class ClassFilter
     End Sub
 
     Private Function SelectFilter() As String
-        Dim dlg As GUIDialogSelect2 = DirectCast(GUIWindowManager.GetWindow(CInt(GUIWindow.Window.WINDOW_DIALOG_SELECT2)), GUIDialogSelect2)
+        Dim dlg As GUIDialogSelect2 = DirectCast(GUIWindowManager.GetWindow(GUIWindow.Window.WINDOW_DIALOG_SELECT2), GUIDialogSelect2)
 
         dlg.SetHeading("Select Filter")
 
@@ -210,7 +210,7 @@ Public Class ClassFilter
     End Function
 
     Private Function SetFilterTitel() As String
-        Dim keyboard As VirtualKeyboard = DirectCast(GUIWindowManager.GetWindow(CInt(GUIWindow.Window.WINDOW_VIRTUAL_KEYBOARD)) _
+        Dim keyboard As VirtualKeyboard = DirectCast(GUIWindowManager.GetWindow(GUIWindow.Window.WINDOW_VIRTUAL_KEYBOARD) _
      , VirtualKeyboard)
 
         ' With no keyboard window the filter is saved with an empty title.

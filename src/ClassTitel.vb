@@ -284,7 +284,7 @@ Public Class ClassTitel : Inherits GUIWindow : Implements ISetupForm
     ''' </summary>
     Sub FilterStreams()
         'Dialog für Auswahl einblenden
-        Dim dlg2 As GUIDialogSelect2 = DirectCast(GUIWindowManager.GetWindow(2009), GUIDialogSelect2)
+        Dim dlg2 As GUIDialogSelect2 = DirectCast(GUIWindowManager.GetWindow(GUIWindow.Window.WINDOW_DIALOG_SELECT2), GUIDialogSelect2)
         dlg2.SetHeading("Select Filter")
 
         For Each m In Sharepoint.Filter.FilterList
@@ -340,7 +340,7 @@ Public Class ClassTitel : Inherits GUIWindow : Implements ISetupForm
     ''' </summary>
     Sub Remove_Station()
         Dim id As String = CntrlFacade.SelectedListItem.DVDLabel
-        Dim dlg As GUIDialogYesNo = DirectCast(GUIWindowManager.GetWindow(100), GUIDialogYesNo)
+        Dim dlg As GUIDialogYesNo = DirectCast(GUIWindowManager.GetWindow(GUIWindow.Window.WINDOW_DIALOG_YES_NO), GUIDialogYesNo)
         dlg.SetHeading("                   remove " + CntrlFacade.SelectedListItem.Label + " ?")
         dlg.DoModal(GUIWindowManager.ActiveWindow)
         If dlg.IsConfirmed Then
@@ -365,7 +365,7 @@ Public Class ClassTitel : Inherits GUIWindow : Implements ISetupForm
     ''' string.
     ''' </summary>
     Private Sub Search_Now()
-        Dim keyboard As VirtualKeyboard = DirectCast(GUIWindowManager.GetWindow(1002), VirtualKeyboard)
+        Dim keyboard As VirtualKeyboard = DirectCast(GUIWindowManager.GetWindow(GUIWindow.Window.WINDOW_VIRTUAL_KEYBOARD), VirtualKeyboard)
         ' If the keyboard window is missing, the current list is left unchanged.
         If keyboard Is Nothing Then
             Return
@@ -405,7 +405,7 @@ Public Class ClassTitel : Inherits GUIWindow : Implements ISetupForm
     ''' </summary>
     Private Sub Set_Favoriten()
         'Dialog für Auswahl einblenden
-        Dim dlg2 As GUIDialogSelect2 = DirectCast(GUIWindowManager.GetWindow(2009), GUIDialogSelect2)
+        Dim dlg2 As GUIDialogSelect2 = DirectCast(GUIWindowManager.GetWindow(GUIWindow.Window.WINDOW_DIALOG_SELECT2), GUIDialogSelect2)
         dlg2.SetHeading("Favoriten")
 
         For Each m In Sharepoint.Favoriten.FavoritenList
@@ -467,7 +467,7 @@ Public Class ClassTitel : Inherits GUIWindow : Implements ISetupForm
         ' IDs of zero or below are ignored.
         If idf > 0 Then
             'Dialog für Auswahl einblenden
-            Dim dlg2 As GUIDialogSelect2 = DirectCast(GUIWindowManager.GetWindow(2009), GUIDialogSelect2)
+            Dim dlg2 As GUIDialogSelect2 = DirectCast(GUIWindowManager.GetWindow(GUIWindow.Window.WINDOW_DIALOG_SELECT2), GUIDialogSelect2)
             dlg2.SetHeading("Add Favorites")
 
             For Each m In Sharepoint.Favoriten.FavoritenList
@@ -514,7 +514,7 @@ Public Class ClassTitel : Inherits GUIWindow : Implements ISetupForm
         Dim id As Integer = CntrlFacade.SelectedListItem.ItemId
         'Dialog für Auswahl einblenden
         If id > 0 Then
-            Dim dlg2 As GUIDialogSelect2 = DirectCast(GUIWindowManager.GetWindow(2009), GUIDialogSelect2)
+            Dim dlg2 As GUIDialogSelect2 = DirectCast(GUIWindowManager.GetWindow(GUIWindow.Window.WINDOW_DIALOG_SELECT2), GUIDialogSelect2)
             dlg2.SetHeading("Remove from Favorites")
 
             For Each m In Sharepoint.Favoriten.FavoritenList

@@ -44,7 +44,7 @@ Namespace MediaPortal.Dialogs
         Private _heading As String = ""
 
         Public Sub New()
-            GetID = 100
+            GetID = Window.WINDOW_DIALOG_YES_NO
         End Sub
 
         Public ReadOnly Property IsConfirmed As Boolean

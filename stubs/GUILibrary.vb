@@ -159,6 +159,7 @@ Namespace MediaPortal.GUI.Library
 
     Public Class GUIWindow
         Public Enum Window
+            WINDOW_DIALOG_YES_NO = 100
             WINDOW_VIRTUAL_KEYBOARD = 1002
             WINDOW_DIALOG_SELECT2 = 2009
         End Enum
