@@ -111,8 +111,8 @@ Public Class ClassTitel : Inherits GUIWindow : Implements ISetupForm
     Protected Overrides Sub OnPageLoad()
         ' Favourites and filters are read again each time the page opens. Stations are read
         ' only while _radios is Nothing.
-        Sharepoint.ReadFavoriten(CStr(Sharepoint.FavoritenPfad))
-        Sharepoint.ReadFilter(CStr(Sharepoint.FilterPfad))
+        Sharepoint.ReadFavoriten(Sharepoint.FavoritenPfad)
+        Sharepoint.ReadFilter(Sharepoint.FilterPfad)
         ' Search_Now replaces _radios with its matches, so after a search this stays set and
         ' Load_Faced lists the search result; the reset button lists all stations again.
         If _radios Is Nothing Then
@@ -347,7 +347,7 @@ Public Class ClassTitel : Inherits GUIWindow : Implements ISetupForm
             For Each t In Sharepoint.Radios.StreamList
                 If t.ID = CDbl(id) Then
                     t.Block = True
-                    CntrlFacade.RemoveSubItem(CObj(id))
+                    CntrlFacade.RemoveSubItem(id)
                     Exit For
                 End If
             Next
@@ -501,7 +501,7 @@ Public Class ClassTitel : Inherits GUIWindow : Implements ISetupForm
                     End If
                 End If
             Next
-            Sharepoint.WriteFavoriten(CStr(Sharepoint.FavoritenPfad), Sharepoint.Favoriten)
+            Sharepoint.WriteFavoriten(Sharepoint.FavoritenPfad, Sharepoint.Favoriten)
         End If
     End Sub
 #End Region
@@ -544,7 +544,7 @@ Public Class ClassTitel : Inherits GUIWindow : Implements ISetupForm
                     Exit For
                 End If
             Next
-            Sharepoint.WriteFavoriten(CStr(Sharepoint.FavoritenPfad), Sharepoint.Favoriten)
+            Sharepoint.WriteFavoriten(Sharepoint.FavoritenPfad, Sharepoint.Favoriten)
         End If
     End Sub
 #End Region
