@@ -228,10 +228,10 @@ Public Class ClassFilter
         If (_sCountrys.Count + _sCitys.Count + _sBitrate.Count + _sGenres.Count > 0) Then
 
             Dim ls As IEnumerable(Of MyStream) = From ts In Sharepoint.Radios.StreamList _
-                                                 Where Sharepoint._contains(_sCountrys, ts.Country) _
-                                                 And Sharepoint._contains(_sCitys, ts.City) _
-                                                 And Sharepoint._contains2(_sGenres, ts.Genres) _
-                                                 And Sharepoint._contains(_sBitrate, ts.Bitrate) _
+                                                 Where Sharepoint.MatchesFilter(_sCountrys, ts.Country) _
+                                                 And Sharepoint.MatchesFilter(_sCitys, ts.City) _
+                                                 And Sharepoint.MatchesGenreFilter(_sGenres, ts.Genres) _
+                                                 And Sharepoint.MatchesFilter(_sBitrate, ts.Bitrate) _
                                                  Select ts Distinct
 
             count = ls.Count()

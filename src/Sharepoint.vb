@@ -80,7 +80,7 @@ Public Module Sharepoint
     End Sub
 
     ''' <summary>True when the list is empty or holds the value.</summary>
-    Public Function _contains(ByVal list As List(Of String), ByVal value As String) As Boolean
+    Public Function MatchesFilter(ByVal list As List(Of String), ByVal value As String) As Boolean
         Return list.Count = 0 OrElse list.Contains(value)
     End Function
 
@@ -88,7 +88,7 @@ Public Module Sharepoint
     ''' True when the list is empty or holds one of the station's genres, split as Sort_Genres
     ''' splits them.
     ''' </summary>
-    Public Function _contains2(ByVal list As List(Of String), ByVal genres As String) As Boolean
+    Public Function MatchesGenreFilter(ByVal list As List(Of String), ByVal genres As String) As Boolean
         Return list.Count = 0 OrElse Split(genres.Replace(", ", ","), ",").Any(Function(g) list.Contains(g))
     End Function
 

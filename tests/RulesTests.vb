@@ -2,12 +2,12 @@
 Public Class RulesTests
 
     <Fact> Public Sub EmptyPartMatchesAll_GenresMatchOneByOne()
-        Assert.True(Sharepoint._contains(New List(Of String), "Austria"))
-        Assert.False(Sharepoint._contains({"Austria"}.ToList(), "Germany"))
-        Assert.True(Sharepoint._contains2(New List(Of String), "Rock"))
-        Assert.True(Sharepoint._contains2({"Blues"}.ToList(), "Jazz,Blues"))
-        Assert.True(Sharepoint._contains2({"Pop"}.ToList(), "Folk, Pop"))
-        Assert.False(Sharepoint._contains2({"Po"}.ToList(), "Folk, Pop"))
+        Assert.True(Sharepoint.MatchesFilter(New List(Of String), "Austria"))
+        Assert.False(Sharepoint.MatchesFilter({"Austria"}.ToList(), "Germany"))
+        Assert.True(Sharepoint.MatchesGenreFilter(New List(Of String), "Rock"))
+        Assert.True(Sharepoint.MatchesGenreFilter({"Blues"}.ToList(), "Jazz,Blues"))
+        Assert.True(Sharepoint.MatchesGenreFilter({"Pop"}.ToList(), "Folk, Pop"))
+        Assert.False(Sharepoint.MatchesGenreFilter({"Po"}.ToList(), "Folk, Pop"))
     End Sub
 
 End Class
