@@ -36,7 +36,7 @@ Public Class ClassFilter
     <SkinControl(204)> Protected ListBitrate As GUICheckListControl = Nothing
 
     <SkinControl(211)> Protected IsCountrys As GUICheckButton = Nothing
-    <SkinControl(212)> Protected IsCoitys As GUICheckButton = Nothing
+    <SkinControl(212)> Protected IsCitys As GUICheckButton = Nothing
     <SkinControl(213)> Protected IsGenres As GUICheckButton = Nothing
     <SkinControl(214)> Protected IsBitrate As GUICheckButton = Nothing
 

@@ -308,10 +308,10 @@ Public Class ClassTitel : Inherits GUIWindow : Implements ISetupForm
         Next
         'DoFilter
         Dim query As IEnumerable(Of MyStream) = From s In Sharepoint.Radios.StreamList _
-                                                Where Sharepoint._contains(actFilter.fCountrys, s.Country) _
-                                                And Sharepoint._contains(actFilter.fCitys, s.City) _
-                                                And Sharepoint._contains2(actFilter.fGenres, s.Genres) _
-                                                And Sharepoint._contains(actFilter.fBitrate, s.Bitrate) _
+                                                Where Sharepoint.MatchesFilter(actFilter.fCountrys, s.Country) _
+                                                And Sharepoint.MatchesFilter(actFilter.fCitys, s.City) _
+                                                And Sharepoint.MatchesGenreFilter(actFilter.fGenres, s.Genres) _
+                                                And Sharepoint.MatchesFilter(actFilter.fBitrate, s.Bitrate) _
                                                 And Not s.Block _
                                                 Select s Distinct
         CntrlFacade.Clear()
@@ -581,13 +581,13 @@ Public Class ClassTitel : Inherits GUIWindow : Implements ISetupForm
     ''' Logo lookup order: a file named after the title in LogoPfad (.png, .jpg, .jpeg, .gif),
     ''' then the station's Logo value, then the skin default.
     ''' </summary>
-    Private Shared Function GetLogo(ByVal titel As MyStream) As String
+    Private Shared Function GetLogo(ByVal stream As MyStream) As String
         ' Plain concatenation, so LogoPfad must end with a separator. "C:\Logos\" and "Radio
         ' X" give "C:\Logos\Radio X.png".
-        Dim png As String = Sharepoint.LogoPfad + titel.Titel + ".png"
-        Dim jpg As String = Sharepoint.LogoPfad + titel.Titel + ".jpg"
-        Dim jpeg As String = Sharepoint.LogoPfad + titel.Titel + ".jpeg"
-        Dim gif As String = Sharepoint.LogoPfad + titel.Titel + ".gif"
+        Dim png As String = Sharepoint.LogoPfad + stream.Titel + ".png"
+        Dim jpg As String = Sharepoint.LogoPfad + stream.Titel + ".jpg"
+        Dim jpeg As String = Sharepoint.LogoPfad + stream.Titel + ".jpeg"
+        Dim gif As String = Sharepoint.LogoPfad + stream.Titel + ".gif"
         If My.Computer.FileSystem.FileExists(png) Then
             Return png
         End If
@@ -600,8 +600,8 @@ Public Class ClassTitel : Inherits GUIWindow : Implements ISetupForm
         If My.Computer.FileSystem.FileExists(gif) Then
             Return gif
         End If
-        If titel.Logo <> "" Then
-            Return titel.Logo
+        If stream.Logo <> "" Then
+            Return stream.Logo
         End If
         Return "DefaultMyRadioStreamBIG.png"
     End Function
